@@ -11,22 +11,22 @@ Public Class ProgramTests
         {"{c2007}", "Microsoft Office Communicator 2007"},
         {"{c2007r2}", "Microsoft Office Communicator 2007 R2"},
         {"{lync2010}", "Microsoft Lync 2010"}}
-    Shared ReadOnly Others As String() = {"{lync2013}", "{other}"}
+    Shared ReadOnly Others As New Dictionary(Of String, String) From {
+        {"{lync2013}", "Microsoft Lync 2013"},
+        {"{other}", "Microsoft Office Communicator 2007 R3"}}
     Const LyncKey = "SOFTWARE\Microsoft\Office\15.0\Lync"
 
     Private Shared Function WithProducts() As ProgramRun
         Dim run = New ProgramRun()
-        For Each product In Listed
+        For Each product In Listed.Concat(Others)
             run.AddProduct(product.Key, product.Value)
         Next
-        run.AddProduct("{lync2013}", "Microsoft Lync 2013")
-        run.AddProduct("{other}", "Microsoft Office Communicator 2007 R3")
         Return run
     End Function
 
     Private Shared Sub AssertListedRemovedOthersKept(run As ProgramRun)
         Assert.All(Listed.Keys, Sub(code) Assert.False(run.IsInstalled(code), code))
-        Assert.All(Others, Sub(code) Assert.True(run.IsInstalled(code), code))
+        Assert.All(Others.Keys, Sub(code) Assert.True(run.IsInstalled(code), code))
     End Sub
 
     ' The program folder less one file, so that the program cannot start it.
@@ -90,18 +90,10 @@ Public Class ProgramTests
         run.Start("Install.exe")
         Assert.Contains("Installation is complete.", Assert.Single(run.Messages))
         AssertListedRemovedOthersKept(run)
-        Assert.Single(inRootStore())
-        inRootStore().ForEach(AddressOf IO.File.Delete)
+        Dim added = inRootStore()
+        added.ForEach(AddressOf IO.File.Delete)
+        Assert.Single(added)
         Assert.Equal("TargetPath=C:\Program Files\Office15\Lync.exe" & vbLf & "IconLocation=C:\Program Files\Office15\Lync.ico" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "Messenger.LNK")))
-    End Sub
-
-    <Fact>
-    Public Sub Install_in_Korean_names_the_shortcut_in_Korean()
-        Dim run = New ProgramRun()
-        run.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Program Files\Office15")
-        run.Start("Install.exe", lang:="ko_KR.UTF-8")
-        Assert.Contains("설치가 완료되었습니다.", Assert.Single(run.Messages))
-        Assert.Equal({"메신저.LNK"}, IO.Directory.GetFiles(run.Desktop).Select(AddressOf IO.Path.GetFileName))
     End Sub
 
     <Fact>
@@ -120,10 +112,10 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Install_without_the_Lync_key_points_the_shortcut_into_its_own_folder()
+    Public Sub Install_in_Korean_without_the_Lync_key_points_the_shortcut_into_its_own_folder()
         Dim run = New ProgramRun()
-        run.Start("Install.exe")
-        Assert.Contains("Installation is complete.", Assert.Single(run.Messages))
-        Assert.StartsWith("TargetPath=" & ProgramRun.ProgramFolder & "\Lync.exe" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "Messenger.LNK")))
+        run.Start("Install.exe", lang:="ko_KR.UTF-8")
+        Assert.Contains("설치가 완료되었습니다.", Assert.Single(run.Messages))
+        Assert.StartsWith("TargetPath=" & ProgramRun.ProgramFolder & "\Lync.exe" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "메신저.LNK")))
     End Sub
 End Class
