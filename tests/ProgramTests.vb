@@ -45,6 +45,16 @@ Public Class ProgramTests
         Return Process.Start(New ProcessStartInfo(copy, "120") With {.UseShellExecute = False})
     End Function
 
+    ' Takes Install's placeholder certificate out of Mono's machine root store; tells how many copies
+    ' were there.
+    Private Shared Function TakeCertificateFromRootStore() As Integer
+        Dim cms = New Security.Cryptography.Pkcs.SignedCms()
+        cms.Decode(IO.File.ReadAllBytes(IO.Path.Combine(ProgramRun.ProgramFolder, "Package", "Certficate.p7b")))
+        Dim found = IO.Directory.GetFiles("/usr/share/.mono/certs/Trust").Where(Function(file) IO.File.ReadAllBytes(file).SequenceEqual(cms.Certificates(0).RawData)).ToList()
+        found.ForEach(AddressOf IO.File.Delete)
+        Return found.Count
+    End Function
+
     <Fact>
     Public Sub UnInstall_removes_exactly_the_listed_products()
         Dim run = WithProducts()
@@ -81,18 +91,11 @@ Public Class ProgramTests
     Public Sub Install_removes_the_listed_products_adds_the_certificate_and_puts_the_shortcut()
         Dim run = WithProducts()
         run.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Program Files\Office15")
-        Dim cms = New Security.Cryptography.Pkcs.SignedCms()
-        cms.Decode(IO.File.ReadAllBytes(IO.Path.Combine(ProgramRun.ProgramFolder, "Package", "Certficate.p7b")))
-        Dim certificate = cms.Certificates(0).RawData
-        Dim inRootStore = Function() IO.Directory.GetFiles("/usr/share/.mono/certs/Trust").Where(Function(file) IO.File.ReadAllBytes(file).SequenceEqual(certificate)).ToList()
-        inRootStore().ForEach(AddressOf IO.File.Delete)
-
+        TakeCertificateFromRootStore()
         run.Start("Install.exe")
         Assert.Contains("Installation is complete.", Assert.Single(run.Messages))
         AssertListedRemovedOthersKept(run)
-        Dim added = inRootStore()
-        added.ForEach(AddressOf IO.File.Delete)
-        Assert.Single(added)
+        Assert.Equal(1, TakeCertificateFromRootStore())
         Assert.Equal("TargetPath=C:\Program Files\Office15\Lync.exe" & vbLf & "IconLocation=C:\Program Files\Office15\Lync.ico" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "Messenger.LNK")))
     End Sub
 
@@ -115,6 +118,7 @@ Public Class ProgramTests
     Public Sub Install_in_Korean_without_the_Lync_key_points_the_shortcut_into_its_own_folder()
         Dim run = New ProgramRun()
         run.Start("Install.exe", lang:="ko_KR.UTF-8")
+        TakeCertificateFromRootStore()
         Assert.Contains("설치가 완료되었습니다.", Assert.Single(run.Messages))
         Assert.StartsWith("TargetPath=" & ProgramRun.ProgramFolder & "\Lync.exe" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "메신저.LNK")))
     End Sub
