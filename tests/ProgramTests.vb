@@ -50,7 +50,8 @@ Public Class ProgramTests
     Private Shared Function TakeCertificateFromRootStore() As Integer
         Dim cms = New Security.Cryptography.Pkcs.SignedCms()
         cms.Decode(IO.File.ReadAllBytes(IO.Path.Combine(ProgramRun.ProgramFolder, "Package", "Certficate.p7b")))
-        Dim found = IO.Directory.GetFiles("/usr/share/.mono/certs/Trust").Where(Function(file) IO.File.ReadAllBytes(file).SequenceEqual(cms.Certificates(0).RawData)).ToList()
+        Dim certificate = cms.Certificates(0).RawData
+        Dim found = IO.Directory.GetFiles("/usr/share/.mono/certs/Trust").Where(Function(file) IO.File.ReadAllBytes(file).SequenceEqual(certificate)).ToList()
         found.ForEach(AddressOf IO.File.Delete)
         Return found.Count
     End Function
