@@ -13,7 +13,8 @@ Public Class ProgramTests
         {"{lync2010}", "Microsoft Lync 2010"}}
     Shared ReadOnly Others As New Dictionary(Of String, String) From {
         {"{lync2013}", "Microsoft Lync 2013"},
-        {"{other}", "Microsoft Office Communicator 2007 R3"}}
+        {"{other}", "Microsoft Office Communicator 2007 R3"},
+        {"{unnamed}", Nothing}}
     Const LyncKey = "SOFTWARE\Microsoft\Office\15.0\Lync"
 
     Private Shared Function WithProducts() As ProgramRun

@@ -43,8 +43,13 @@ Partial Friend Class Install
 		pMsiObject = CreateObject("WindowsInstaller.Installer")
 		If Err.Number = 0 Then
 			For Each pProduct In pMsiObject.Products
+				' A product whose name can't be read keeps pProductName empty and matches no name below.
+				' Err is cleared after each lookup: a failed lookup (also of a product just removed) is
+				' no failed removal.
+				pProductName = ""
 				'Delete Office Communicator 2005
 				pProductName = pMsiObject.ProductInfo(pProduct, "ProductName")
+				Err.Clear()
 				If pProductName = "Microsoft Office Communicator 2005" Then
 					On Error Resume Next
 					' /X uninstalls by product code, /Passive shows progress without prompts, and
@@ -52,8 +57,8 @@ Partial Friend Class Install
 					' time.
 					pShell.Run("msiexec /X" & pProduct & " /norestart /Passive", 1, True)
 				End If
-				' This runs for every product, matched or not, and Err is not cleared in the loop,
-				' so any earlier error ends the program here.
+				' This runs for every product, matched or not; as Err is cleared after each name
+				' lookup, only a failure to start msiexec ends the program here.
 				If Err.Number Then
 					MsgBox("Delete Error!! Office Communicator 2005 : " & Err.Description)
 					pShell = Nothing
@@ -63,6 +68,7 @@ Partial Friend Class Install
 
 				'Delete Office Live Meeting 2007 Outlook Add-in
 				pProductName = pMsiObject.ProductInfo(pProduct, "ProductName")
+				Err.Clear()
 				' Product names must match exactly; this is the Korean-localized name of the
 				' add-in.
 				If pProductName = "Microsoft Office Outlook용 Microsoft 회의 추가 기능" Then
@@ -79,6 +85,7 @@ Partial Friend Class Install
 
 				'Delete Office Live Meeting 2007
 				pProductName = pMsiObject.ProductInfo(pProduct, "ProductName")
+				Err.Clear()
 				If pProductName = "Microsoft Office Live Meeting 2007" Then
 					On Error Resume Next
 					pShell.Run("msiexec /X" & pProduct & " /norestart /Passive", 1, True)
@@ -92,6 +99,7 @@ Partial Friend Class Install
 
 				'Delete Office Communicator 2007
 				pProductName = pMsiObject.ProductInfo(pProduct, "ProductName")
+				Err.Clear()
 				If pProductName = "Microsoft Office Communicator 2007" Then
 					On Error Resume Next
 					pShell.Run("msiexec /X" & pProduct & " /norestart /Passive", 1, True)
@@ -105,6 +113,7 @@ Partial Friend Class Install
 
 				'Delete Office Communicator 2007 R2
 				pProductName = pMsiObject.ProductInfo(pProduct, "ProductName")
+				Err.Clear()
 				If pProductName = "Microsoft Office Communicator 2007 R2" Then
 					On Error Resume Next
 					pShell.Run("msiexec /X" & pProduct & " /norestart /Passive", 1, True)
@@ -118,6 +127,7 @@ Partial Friend Class Install
 
 				'Delete Microsoft Lync 2010
 				pProductName = pMsiObject.ProductInfo(pProduct, "ProductName")
+				Err.Clear()
 				If pProductName = "Microsoft Lync 2010" Then
 					On Error Resume Next
 					pShell.Run("msiexec /X" & pProduct & " /norestart /Passive", 1, True)
