@@ -117,11 +117,36 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Install_in_Korean_without_the_Lync_key_points_the_shortcut_into_its_own_folder()
+    Public Sub Install_in_Korean_names_the_shortcut_and_tells_the_end_in_Korean()
         Dim run = New ProgramRun()
+        run.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Office15")
         run.Start("Install.exe", lang:="ko_KR.UTF-8")
         TakeCertificateFromRootStore()
         Assert.Contains("설치가 완료되었습니다.", Assert.Single(run.Messages))
-        Assert.StartsWith("TargetPath=" & ProgramRun.ProgramFolder & "\Lync.exe" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "메신저.LNK")))
+        Assert.StartsWith("TargetPath=C:\Office15\Lync.exe" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "메신저.LNK")))
+    End Sub
+
+    ' Without the Lync key, without certmgr.exe in Package\ and with a file where the desktop should be.
+    <Fact>
+    Public Sub Install_when_a_step_fails_says_which_and_does_not_tell_it_complete()
+        Dim noLyncKey = New ProgramRun()
+        noLyncKey.Start("Install.exe")
+        TakeCertificateFromRootStore()
+        Assert.Contains("Lync InstallationDirectory Error!!", Assert.Single(noLyncKey.Messages))
+        Assert.False(IO.Directory.Exists(noLyncKey.Desktop))
+
+        Dim noCertmgr = New ProgramRun()
+        noCertmgr.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Office15")
+        noCertmgr.Start("Install.exe", programFolder:=FolderWithout(noCertmgr, "Package"))
+        Assert.Contains("Certificate Error!!", Assert.Single(noCertmgr.Messages))
+        Assert.Equal(0, TakeCertificateFromRootStore())
+
+        Dim desktopIsFile = New ProgramRun()
+        desktopIsFile.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Office15")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(desktopIsFile.Desktop))
+        IO.File.WriteAllText(desktopIsFile.Desktop, "")
+        desktopIsFile.Start("Install.exe")
+        TakeCertificateFromRootStore()
+        Assert.Contains("Shortcut Error!!", Assert.Single(desktopIsFile.Messages))
     End Sub
 End Class

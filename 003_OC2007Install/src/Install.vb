@@ -146,9 +146,13 @@ Partial Friend Class Install
 		On Error Resume Next
 		pFileName = My.Application.Info.DirectoryPath
 		' Adds the certificate to the local machine Root store. The quotes from Chr(34) keep paths
-		' with spaces whole, vbHide hides the window, and True waits for certmgr to finish. Any
-		' failure here is passed over silently.
+		' with spaces whole, vbHide hides the window, and True waits for certmgr to finish. A
+		' failure to start certmgr ends the program here.
 		pShell.Run(Chr(34) & pFileName & "\Package\certmgr.exe"" -add -c """ & pFileName & "\Package\Certficate.p7b"" -s -r localMachine root", vbHide, True)
+		If Err.Number Then
+			MsgBox("Certificate Error!! : " & Err.Description)
+			End
+		End If
 		
 		r = Nothing
 		' ProgramFiles(x86) is defined only on 64-bit Windows. There the 64-bit view is tried
@@ -163,9 +167,14 @@ Partial Friend Class Install
 			r = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Office\15.0\Lync", False)
 		End If
 
-		' If no Lync key was opened, this fails silently and pFileName still holds the application
-		' directory, so the shortcut points there.
+		' A failed try of the 64-bit view above is no error once the 32-bit view is read. If no Lync
+		' key or no InstallationDirectory is found, the program ends here and puts no shortcut.
+		On Error Resume Next
 		pFileName = r.GetValue("InstallationDirectory").ToString
+		If Err.Number Then
+			MsgBox("Lync InstallationDirectory Error!! : " & Err.Description)
+			End
+		End If
 		
 		pIEAddOn = pShell.specialfolders("desktop")
 		' Hex gives uppercase with no leading zeros, so Korean (LANGID 0x0412) compares as "412".
@@ -179,9 +188,10 @@ Partial Friend Class Install
 		pStartUpName.IconLocation = pFileName & "\Lync.ico"
 		pStartUpName.TargetPath = pFileName & "\Lync.exe"
 		pStartUpName.Save()
-		' The error is cleared so the completion message appears even if earlier steps failed.
+		' The completion message appears only when the shortcut was saved.
 		If Err.Number Then
-			Err.Clear()
+			MsgBox("Shortcut Error!! : " & Err.Description)
+			End
 		End If
 		pShell = Nothing
 		
