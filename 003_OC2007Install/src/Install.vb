@@ -339,12 +339,12 @@ Function OpenSubKey(ByVal ParentKey As Microsoft.Win32.RegistryKey, ByVal SubKey
 	' 0 (ERROR_SUCCESS) is the only success code
 	If Not rc = ERROR_SUCCESS Then
 		Dim newErr As ComponentModel.Win32Exception
-		newErr = New ComponentModel.Win32Exception
+		newErr = New ComponentModel.Win32Exception(rc)
 		Throw New Exception("OpenSubKey: Exception encountered opening key", newErr)
 	End If
 
-	' ownsHandle is False, so disposing the returned key does not close hKey.
-	Return PointerToRegistryKey(New IntPtr(hKey), Writeable, False)
+	' ownsHandle is True, so the returned key closes hKey when it is disposed or collected.
+	Return PointerToRegistryKey(New IntPtr(hKey), Writeable, True)
 
 End Function
 
