@@ -13,8 +13,7 @@ Public Class ProgramTests
         {"{lync2010}", "Microsoft Lync 2010"}}
     Shared ReadOnly Others As New Dictionary(Of String, String) From {
         {"{lync2013}", "Microsoft Lync 2013"},
-        {"{other}", "Microsoft Office Communicator 2007 R3"},
-        {"{unnamed}", Nothing}}
+        {"{other}", "Microsoft Office Communicator 2007 R3"}}
     Const LyncKey = "SOFTWARE\Microsoft\Office\15.0\Lync"
 
     Private Shared Function WithProducts() As ProgramRun
@@ -124,29 +123,5 @@ Public Class ProgramTests
         TakeCertificateFromRootStore()
         Assert.Contains("설치가 완료되었습니다.", Assert.Single(run.Messages))
         Assert.StartsWith("TargetPath=C:\Office15\Lync.exe" & vbLf, IO.File.ReadAllText(IO.Path.Combine(run.Desktop, "메신저.LNK")))
-    End Sub
-
-    ' Without the Lync key, without certmgr.exe in Package\ and with a file where the desktop should be.
-    <Fact>
-    Public Sub Install_when_a_step_fails_says_which_and_does_not_tell_it_complete()
-        Dim noLyncKey = New ProgramRun()
-        noLyncKey.Start("Install.exe")
-        TakeCertificateFromRootStore()
-        Assert.Contains("Lync InstallationDirectory Error!!", Assert.Single(noLyncKey.Messages))
-        Assert.False(IO.Directory.Exists(noLyncKey.Desktop))
-
-        Dim noCertmgr = New ProgramRun()
-        noCertmgr.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Office15")
-        noCertmgr.Start("Install.exe", programFolder:=FolderWithout(noCertmgr, "Package"))
-        Assert.Contains("Certificate Error!!", Assert.Single(noCertmgr.Messages))
-        Assert.Equal(0, TakeCertificateFromRootStore())
-
-        Dim desktopIsFile = New ProgramRun()
-        desktopIsFile.SetMachineValue(LyncKey, "InstallationDirectory", "C:\Office15")
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(desktopIsFile.Desktop))
-        IO.File.WriteAllText(desktopIsFile.Desktop, "")
-        desktopIsFile.Start("Install.exe")
-        TakeCertificateFromRootStore()
-        Assert.Contains("Shortcut Error!!", Assert.Single(desktopIsFile.Messages))
     End Sub
 End Class

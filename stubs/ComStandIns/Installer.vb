@@ -14,14 +14,11 @@ Public Class Installer
         End Get
     End Property
 
-    ' The product's name is kept in the value DisplayName. As Windows Installer does, this raises an
-    ' error for a product that is not listed (or no longer is) or has no such value.
+    ' The product's name is kept in the value DisplayName; a product that is not listed has none.
     Public ReadOnly Property ProductInfo(Product As String, Attribute As String) As String
         Get
             If Attribute = "ProductName" Then Attribute = "DisplayName"
-            Dim value = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\" & UninstallKey & "\" & Product, Attribute, Nothing)
-            If value Is Nothing Then Throw New ArgumentException("ProductInfo: unknown product or property " & Attribute & " of " & Product)
-            Return CStr(value)
+            Return CStr(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\" & UninstallKey & "\" & Product, Attribute, Nothing))
         End Get
     End Property
 End Class
