@@ -4,103 +4,103 @@ Partial Friend Class UnInstall
     Inherits System.Windows.Forms.Form
     Private Sub UnInstall_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Dim WSHShell As Object
-        Dim PathName As Object
-        Dim keys As Object
+        Dim Product As Object
+        Dim MsiObject As Object
         On Error Resume Next
         WSHShell = CreateObject("WScript.Shell")
         If Err.Number Then
             MsgBox("CreateObject ""WScript.Shell"" ERROR!! : " & Err.Description)
             End
         End If
-        PathName = ""
+        Product = ""
  
         ' Executing On Error Resume Next again also clears Err, so an earlier failure is not
         ' mistaken for one here.
         On Error Resume Next
-        keys = CreateObject("WindowsInstaller.Installer")
+        MsiObject = CreateObject("WindowsInstaller.Installer")
 
         ' If the Windows Installer object cannot be created, nothing is removed and the program
         ' ends without a message.
         If Err.Number = 0 Then
-            For Each PathName In keys.Products
+            For Each Product In MsiObject.Products
                 ' Names must match the installed ProductName exactly, including the Korean name of
                 ' the localized add-in.
-                Select Case keys.ProductInfo(PathName, "ProductName")
+                Select Case MsiObject.ProductInfo(Product, "ProductName")
 
 
                     Case "Microsoft Office Communicator 2005"
                         On Error Resume Next
-                        ' PathName is a product code from Products. Waiting (True) makes each
+                        ' Product is a product code from Products. Waiting (True) makes each
                         ' uninstall finish before the next starts. Err reports only a failure to
                         ' launch msiexec.
-                        WSHShell.Run("msiexec /X" & PathName & " /norestart /Passive", 1, True)
+                        WSHShell.Run("msiexec /X" & Product & " /norestart /Passive", 1, True)
 
                         If Err.Number Then
                             MsgBox("Delete Error!! Office Communicator 2005 : " & Err.Description)
                             WSHShell = Nothing
-                            keys = Nothing
+                            MsiObject = Nothing
                             End
                         End If
 
                     Case "Microsoft Office Outlook용 Microsoft 회의 추가 기능"
                         On Error Resume Next
-                        WSHShell.Run("msiexec /X" & PathName & " /norestart /Passive", 1, True)
+                        WSHShell.Run("msiexec /X" & Product & " /norestart /Passive", 1, True)
 
                         If Err.Number Then
                             MsgBox("Delete Error!! Office Live Meeting 2007 Outlook Add-in : " & Err.Description)
                             WSHShell = Nothing
-                            keys = Nothing
+                            MsiObject = Nothing
                             End
                         End If
 
                     Case "Microsoft Office Live Meeting 2007"
                         On Error Resume Next
-                        WSHShell.Run("msiexec /X" & PathName & " /norestart /Passive", 1, True)
+                        WSHShell.Run("msiexec /X" & Product & " /norestart /Passive", 1, True)
 
                         If Err.Number Then
                             MsgBox("Delete Error!! Office Live Meeting 2007 : " & Err.Description)
                             WSHShell = Nothing
-                            keys = Nothing
+                            MsiObject = Nothing
                             End
                         End If
 
                     Case "Microsoft Office Communicator 2007"
                         On Error Resume Next
-                        WSHShell.Run("msiexec /X" & PathName & " /norestart /Passive", 1, True)
+                        WSHShell.Run("msiexec /X" & Product & " /norestart /Passive", 1, True)
 
                         If Err.Number Then
                             MsgBox("Delete Error!! Office Communicator 2007 : " & Err.Description)
                             WSHShell = Nothing
-                            keys = Nothing
+                            MsiObject = Nothing
                             End
                         End If
 
                     Case "Microsoft Office Communicator 2007 R2"
                         On Error Resume Next
-                        WSHShell.Run("msiexec /X" & PathName & " /norestart /Passive", 1, True)
+                        WSHShell.Run("msiexec /X" & Product & " /norestart /Passive", 1, True)
 
                         If Err.Number Then
                             MsgBox("Delete Error!! Office Communicator 2007 : " & Err.Description)
                             WSHShell = Nothing
-                            keys = Nothing
+                            MsiObject = Nothing
                             End
                         End If
 
                     Case "Microsoft Lync 2010"
                         On Error Resume Next
-                        WSHShell.Run("msiexec /X" & PathName & " /norestart /Passive", 1, True)
+                        WSHShell.Run("msiexec /X" & Product & " /norestart /Passive", 1, True)
 
                         If Err.Number Then
                             MsgBox("Delete Error!! Microsoft Lync 2010 : " & Err.Description)
                             WSHShell = Nothing
-                            keys = Nothing
+                            MsiObject = Nothing
                             End
                         End If
 
 
                 End Select
             Next
-            keys = Nothing
+            MsiObject = Nothing
         End If
 
         WSHShell = Nothing
@@ -138,13 +138,13 @@ Partial Friend Class UnInstall
         RegExp.Pattern = ".*\.sharepoint\.dev.*\n"
         RegExp.IgnoreCase = True
         RegExp.Global = True
-        Dim RR As Object
-        RR = RegExp.Replace(File_Data, "")
+        Dim New_Data As Object
+        New_Data = RegExp.Replace(File_Data, "")
 
         TS = FSO.OpenTextFile(szFileName, 2S)
 
         ' WriteLine adds one line break after the text.
-        TS.WriteLine(RR)
+        TS.WriteLine(New_Data)
         TS.Close()
 
         FSO = Nothing

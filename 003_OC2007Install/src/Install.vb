@@ -15,10 +15,10 @@ Partial Friend Class Install
 		Dim pMsiObject As Object
 		Dim pProduct As Object
 		Dim pProductName As Object
-		Dim pStartUpName As Object
-		Dim pIEAddOn As Object
-		Dim pRegLnk As Object
-		Dim pFileName As Object
+		Dim pShortcut As Object
+		Dim pDesktopPath As Object
+		Dim pShortcutPath As Object
+		Dim pFolderPath As Object
 		Dim pShell As Object
 		Dim noAdmin As Boolean
 		Dim r As Microsoft.Win32.RegistryKey
@@ -144,11 +144,11 @@ Partial Friend Class Install
 		pMsiObject = Nothing
 		
 		On Error Resume Next
-		pFileName = My.Application.Info.DirectoryPath
+		pFolderPath = My.Application.Info.DirectoryPath
 		' Adds the certificate to the local machine Root store. The quotes from Chr(34) keep paths
 		' with spaces whole, vbHide hides the window, and True waits for certmgr to finish. A
 		' failure to start certmgr ends the program here.
-		pShell.Run(Chr(34) & pFileName & "\Package\certmgr.exe"" -add -c """ & pFileName & "\Package\Certficate.p7b"" -s -r localMachine root", vbHide, True)
+		pShell.Run(Chr(34) & pFolderPath & "\Package\certmgr.exe"" -add -c """ & pFolderPath & "\Package\Certficate.p7b"" -s -r localMachine root", vbHide, True)
 		If Err.Number Then
 			MsgBox("Certificate Error!! : " & Err.Description)
 			End
@@ -170,24 +170,24 @@ Partial Friend Class Install
 		' A failed try of the 64-bit view above is no error once the 32-bit view is read. If no Lync
 		' key or no InstallationDirectory is found, the program ends here and puts no shortcut.
 		On Error Resume Next
-		pFileName = r.GetValue("InstallationDirectory").ToString
+		pFolderPath = r.GetValue("InstallationDirectory").ToString
 		If Err.Number Then
 			MsgBox("Lync InstallationDirectory Error!! : " & Err.Description)
 			End
 		End If
 		
-		pIEAddOn = pShell.specialfolders("desktop")
+		pDesktopPath = pShell.specialfolders("desktop")
 		' Hex gives uppercase with no leading zeros, so Korean (LANGID 0x0412) compares as "412".
 		If Hex(GetSystemDefaultUILanguage()) = "412" Then
-			pRegLnk = pIEAddOn & "\메신저.LNK"
+			pShortcutPath = pDesktopPath & "\메신저.LNK"
 		Else
-			pRegLnk = pIEAddOn & "\Messenger.LNK"
+			pShortcutPath = pDesktopPath & "\Messenger.LNK"
 		End If
 		
-		pStartUpName = pShell.CreateShortcut(pRegLnk)
-		pStartUpName.IconLocation = pFileName & "\Lync.ico"
-		pStartUpName.TargetPath = pFileName & "\Lync.exe"
-		pStartUpName.Save()
+		pShortcut = pShell.CreateShortcut(pShortcutPath)
+		pShortcut.IconLocation = pFolderPath & "\Lync.ico"
+		pShortcut.TargetPath = pFolderPath & "\Lync.exe"
+		pShortcut.Save()
 		' The completion message appears only when the shortcut was saved.
 		If Err.Number Then
 			MsgBox("Shortcut Error!! : " & Err.Description)
@@ -209,7 +209,7 @@ Partial Friend Class Install
 	Private Sub RegHostsFile(ByRef pFileName As Object)
 		Dim pHostsFile As Object
 		Dim fso As Object
-		Dim pLine As Object
+		Dim pTextStream As Object
 		Dim regEx As Object
 		Dim strText As Object
 		Dim strNewText As Object
@@ -218,9 +218,9 @@ Partial Friend Class Install
 		
 		fso = CreateObject("Scripting.FileSystemObject")
 		
-		pLine = fso.OpenTextFile(pHostsFile, 1S)
-		strText = pLine.ReadAll
-		pLine.Close()
+		pTextStream = fso.OpenTextFile(pHostsFile, 1S)
+		strText = pTextStream.ReadAll
+		pTextStream.Close()
 		
 		regEx = CreateObject("VBScript.RegExp")
 		' The pattern needs a trailing \n, so a matching last line without a newline is kept.
@@ -235,12 +235,12 @@ Partial Friend Class Install
 		strNewText = strNewText & vbCrLf & "10.0.13.12  dialin.corp.example"
 		
 		' Mode 2 is ForWriting, which truncates the file before the rewritten text is written.
-		pLine = fso.OpenTextFile(pHostsFile, 2S)
-		pLine.WriteLine(strNewText)
-		pLine.Close()
+		pTextStream = fso.OpenTextFile(pHostsFile, 2S)
+		pTextStream.WriteLine(strNewText)
+		pTextStream.Close()
 		
 		fso = Nothing
-		pLine = Nothing
+		pTextStream = Nothing
 	End Sub
 	
 	''' <summary>
