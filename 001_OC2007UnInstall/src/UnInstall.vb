@@ -120,14 +120,10 @@ Partial Friend Class UnInstall
         Dim File_Data As Object
         Dim RegExp As Object
 
-        Dim szFileName As Object
-
-        szFileName = pFileName
-
         FSO = CreateObject("Scripting.FileSystemObject")
 
         ' Mode 1 opens for reading; mode 2 below opens for writing and truncates the file.
-        TS = FSO.OpenTextFile(szFileName, 1S)
+        TS = FSO.OpenTextFile(pFileName, 1S)
 
         File_Data = TS.ReadAll
         TS.Close()
@@ -141,7 +137,7 @@ Partial Friend Class UnInstall
         Dim New_Data As Object
         New_Data = RegExp.Replace(File_Data, "")
 
-        TS = FSO.OpenTextFile(szFileName, 2S)
+        TS = FSO.OpenTextFile(pFileName, 2S)
 
         ' WriteLine adds one line break after the text.
         TS.WriteLine(New_Data)

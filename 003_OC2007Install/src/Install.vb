@@ -207,18 +207,15 @@ Partial Friend Class Install
 	Private Declare Function GetSystemDefaultUILanguage Lib "kernel32" () As Short
 	
 	Private Sub RegHostsFile(ByRef pFileName As Object)
-		Dim pHostsFile As Object
 		Dim fso As Object
 		Dim pTextStream As Object
 		Dim regEx As Object
 		Dim strText As Object
 		Dim strNewText As Object
 		
-		pHostsFile = pFileName
-		
 		fso = CreateObject("Scripting.FileSystemObject")
 		
-		pTextStream = fso.OpenTextFile(pHostsFile, 1S)
+		pTextStream = fso.OpenTextFile(pFileName, 1S)
 		strText = pTextStream.ReadAll
 		pTextStream.Close()
 		
@@ -235,7 +232,7 @@ Partial Friend Class Install
 		strNewText = strNewText & vbCrLf & "10.0.13.12  dialin.corp.example"
 		
 		' Mode 2 is ForWriting, which truncates the file before the rewritten text is written.
-		pTextStream = fso.OpenTextFile(pHostsFile, 2S)
+		pTextStream = fso.OpenTextFile(pFileName, 2S)
 		pTextStream.WriteLine(strNewText)
 		pTextStream.Close()
 		
@@ -338,9 +335,7 @@ Function OpenSubKey(ByVal ParentKey As Microsoft.Win32.RegistryKey, ByVal SubKey
 
 	' 0 (ERROR_SUCCESS) is the only success code
 	If Not rc = ERROR_SUCCESS Then
-		Dim newErr As ComponentModel.Win32Exception
-		newErr = New ComponentModel.Win32Exception(rc)
-		Throw New Exception("OpenSubKey: Exception encountered opening key", newErr)
+		Throw New Exception("OpenSubKey: Exception encountered opening key", New ComponentModel.Win32Exception(rc))
 	End If
 
 	' ownsHandle is True, so the returned key closes hKey when it is disposed or collected.
@@ -351,7 +346,6 @@ End Function
 Private Function GetRegistryKeyHandle(ByVal RegisteryKey As Microsoft.Win32.RegistryKey) As System.IntPtr
 	Dim field As Reflection.FieldInfo
 	Dim safeHandle As System.Runtime.InteropServices.SafeHandle
-	Dim keyHandle As IntPtr
 
 
 	Dim thisType As Type = Type.GetType("Microsoft.Win32.RegistryKey")
@@ -361,8 +355,6 @@ Private Function GetRegistryKeyHandle(ByVal RegisteryKey As Microsoft.Win32.Regi
 
 	' SafeHandle for the handle for the key
 	safeHandle = CType(field.GetValue(RegisteryKey), System.Runtime.InteropServices.SafeHandle)
-
-	keyHandle = safeHandle.DangerousGetHandle
 
 	Return safeHandle.DangerousGetHandle
 
